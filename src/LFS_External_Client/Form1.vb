@@ -329,8 +329,8 @@ Public Class Form1
     End Sub
 
     Private Sub IS_TOC(ByVal TOC As Packets.IS_TOC)
-        Me.Vehicles(GetPlyIdx(TOC.OldUCID)).UNID = TOC.NewUCID
-        Me.Vehicles(GetPlyIdx(TOC.OldUCID)).PLID = TOC.PLID
+        Me.Vehicles(GetPlyIdx(TOC.PLID)).UNID = TOC.NewUCID
+        Me.Vehicles(GetPlyIdx(TOC.PLID)).PLID = TOC.PLID
     End Sub
 
     Private Sub IS_PLL(ByVal PLL As Packets.IS_PLL)

@@ -149,6 +149,7 @@ Module Program
                     ver(18) = 4
                     If data(2) <> 0 Then Send(client, ver, data(2))
                 ElseIf data(1) = 3 Then
+                    Console.WriteLine("IS_TINY request " & data(3))
                     Select Case data(3)
                         Case 2
                             Console.WriteLine("InSim client closed")

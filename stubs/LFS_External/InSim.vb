@@ -92,6 +92,7 @@ Namespace InSim
         Public Event III_Received(ByVal III As Packets.IS_III)
         Public Event REPLY_Received()
 
+        Private Shared ReadOnly Dispatching As New Object
         Private ReadOnly _Settings As InSimSettings
         Private _Client As TcpClient
         Private _Closing As Boolean
@@ -179,7 +180,11 @@ Namespace InSim
             Do
                 Dim packet As Byte() = ReadPacket()
                 If packet IsNot Nothing Then
-                    Dispatch(packet)
+                    ' Form1 connects twice and keeps its lists without locks, so the packets of
+                    ' all connections are handed over one at a time.
+                    SyncLock Dispatching
+                        Dispatch(packet)
+                    End SyncLock
                 ElseIf _Closing OrElse Not Reconnect() Then
                     Return
                 End If
