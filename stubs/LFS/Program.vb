@@ -1,6 +1,6 @@
 ' Stand-in for the racing game LFS, which is not on these machines and is not rebuilt. Its process
 ' is named LFS, as Form1 looks for. It serves InSim (TCP 127.0.0.1:29999) to any number of clients
-' and sends OutGauge to 127.0.0.1:35555, with the layouts of shared/insim-packets.md. Each line
+' and sends OutGauge to 127.0.0.1:35555, with InSim 4's and OutGauge's layouts. Each line
 ' typed on standard input sends one packet, built from the values typed, and keeps the state that
 ' the InSim requests are answered from:
 '   ncn UCID UName PName        cnl UCID               cpr UCID PName Plate

@@ -1,6 +1,6 @@
 ' Stand-in for the InSim/OutGauge client library: the InSim connection that Form1 opens to the
 ' game, with the settings, requests and events that Form1 uses. It speaks InSim 4 over TCP with
-' the layouts of shared/insim-packets.md and raises each event on its own receive thread.
+' InSim 4's packet layouts and raises each event on its own receive thread.
 Namespace InSim.Flags
 
     <System.Flags()> _
@@ -119,10 +119,13 @@ Namespace InSim
             receiver.Start()
         End Sub
 
-        ''' <summary>Says goodbye with TINY_CLOSE; ConnectionLost is not raised.</summary>
+        ''' <summary>
+        ''' Says goodbye with TINY_CLOSE; ConnectionLost is not raised, and a reconnection under way
+        ''' stops.
+        ''' </summary>
         Public Sub Close()
+            _Closing = True
             If _State = InSimState.Connected Then
-                _Closing = True
                 _State = InSimState.Disconnected
                 Send(New Byte() {4, 3, 0, 2})
                 _Client.Close()
@@ -219,12 +222,19 @@ Namespace InSim
         Private Function Reconnect() As Boolean
             _State = InSimState.Disconnected
             _Client.Close()
-            RaiseEvent ConnectionLost()
+            ' Form1 shows a message box for each; two built at once on two threads break Mono's
+            ' X connection, so these are raised one at a time like the packets.
+            SyncLock Dispatching
+                RaiseEvent ConnectionLost()
+            End SyncLock
             For attempt As Integer = 1 To _Settings.ReconnectTries
                 Thread.Sleep(1000)
+                If _Closing Then Return False
                 Try
                     Open()
-                    RaiseEvent Reconnected()
+                    SyncLock Dispatching
+                        If Not _Closing Then RaiseEvent Reconnected()
+                    End SyncLock
                     Return True
                 Catch ex As UnableToConnectToInSimException
                 End Try

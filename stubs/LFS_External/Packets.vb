@@ -1,5 +1,5 @@
 ' Stand-in for the InSim/OutGauge client library: the packets that Form1 names, with the fields
-' that it reads, decoded from the byte layouts of shared/insim-packets.md. The types that Form1
+' that it reads, decoded from InSim 4's and OutGauge's byte layouts. The types that Form1
 ' only names in its handlers carry no fields.
 Namespace Packets
 

@@ -48,8 +48,8 @@ Friend Class Game
 End Class
 
 ''' <summary>
-''' Form1 on a UI thread of its own. Each message box is read into Notices and closed, as the
-''' user's OK would close it; what Messenger is handed (standard output) is kept in Messenger.
+''' Form1 on a UI thread of its own. Each message box is read into Notices and closed with its OK
+''' button; what Messenger is handed (standard output) is kept in Messenger.
 ''' </summary>
 Friend Module Ui
 
@@ -58,6 +58,7 @@ Friend Module Ui
     Friend ReadOnly Notices As New List(Of String)
     Friend ReadOnly Messenger As New Recorder(Console.Out)
     Private ReadOnly Links As New List(Of InSim.InSimInterface)
+    Private ReadOnly LoopThread As Thread
     Private Host As Control
 
     Sub New()
@@ -65,15 +66,15 @@ Friend Module Ui
         ' The loop's thread must not touch this module while it is still being set up.
         Dim ready As New ManualResetEvent(False)
         Dim created As Control = Nothing
-        Dim loopThread As New Thread(Sub()
-                                         created = New Control()
-                                         created.CreateControl()
-                                         ready.Set()
-                                         Application.Run()
-                                     End Sub)
-        loopThread.IsBackground = True
-        loopThread.SetApartmentState(ApartmentState.STA)
-        loopThread.Start()
+        LoopThread = New Thread(Sub()
+                                    created = New Control()
+                                    created.CreateControl()
+                                    ready.Set()
+                                    Application.Run()
+                                End Sub)
+        LoopThread.IsBackground = True
+        LoopThread.SetApartmentState(ApartmentState.STA)
+        LoopThread.Start()
         ready.WaitOne()
         Host = created
         Dim watcher As New Thread(AddressOf CloseNotices)
@@ -106,6 +107,12 @@ Friend Module Ui
             link.Close()
         Next
         Links.Clear()
+    End Sub
+
+    ''' <summary>Ends the loop, which disposes the forms left on it, so that the run can end.</summary>
+    Friend Sub Finish()
+        Run(AddressOf Application.ExitThread)
+        LoopThread.Join()
     End Sub
 
     Friend Function Run(Of T)(ByVal work As Func(Of T)) As T
@@ -155,7 +162,7 @@ Friend Module Ui
                     SyncLock Notices
                         Notices.Add(CStr(Field(box, "msgbox_text")))
                     End SyncLock
-                    box.BeginInvoke(New MethodInvoker(AddressOf box.Close))
+                    box.BeginInvoke(New MethodInvoker(AddressOf box.AcceptButton.PerformClick))
                 End If
             Next
         Loop
@@ -192,7 +199,25 @@ Friend Module Ui
     End Class
 End Module
 
-''' <summary>A test with Form1 and, where it starts one, the game; both are let go after it.</summary>
+''' <summary>All the tests share the loop, which ends after the last of them.</summary>
+<CollectionDefinition("Form1")>
+Public Class Form1Collection
+    Implements ICollectionFixture(Of LoopEnd)
+End Class
+
+Public Class LoopEnd
+    Implements IDisposable
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Ui.Finish()
+    End Sub
+End Class
+
+''' <summary>
+''' A test with Form1 and, where it starts one, the game; both are let go after it, and the form
+''' is hidden so that it no longer paints.
+''' </summary>
+<Collection("Form1")>
 Public MustInherit Class FormTest
     Implements IDisposable
 
@@ -213,5 +238,6 @@ Public MustInherit Class FormTest
     Public Sub Dispose() Implements IDisposable.Dispose
         Ui.CloseInSim()
         If Game IsNot Nothing Then Game.Dispose()
+        If Form IsNot Nothing Then Ui.Run(AddressOf Form.Hide)
     End Sub
 End Class
