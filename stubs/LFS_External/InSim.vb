@@ -1,6 +1,6 @@
 ' Stand-in for the InSim/OutGauge client library: the InSim connection that Form1 opens to the
 ' game, with the settings, requests and events that Form1 uses. It speaks InSim 4 over TCP with
-' InSim 4's packet layouts and raises each event on its own receive thread.
+' InSim 4's packet layouts and raises each packet's event on its own receive thread.
 Namespace InSim.Flags
 
     <System.Flags()> _
@@ -97,6 +97,7 @@ Namespace InSim
         Private _Client As TcpClient
         Private _Closing As Boolean
         Private _State As InSimState = InSimState.Disconnected
+        Private _Connector As SynchronizationContext
 
         Public Sub New(ByVal Settings As InSimSettings)
             _Settings = Settings
@@ -113,6 +114,7 @@ Namespace InSim
         ''' UnableToConnectToInSimException when nothing accepts the connection.
         ''' </summary>
         Public Sub Connect()
+            _Connector = SynchronizationContext.Current
             Open()
             Dim receiver As New Thread(AddressOf Receive)
             receiver.IsBackground = True
@@ -217,15 +219,16 @@ Namespace InSim
 
         ''' <summary>
         ''' Raises ConnectionLost, then tries the settings' number of times, a second apart, to
-        ''' connect again; raises Reconnected when one succeeds.
+        ''' connect again; raises Reconnected when one succeeds. Form1 shows a message box for
+        ''' each, and a message box shown off the thread that runs the forms breaks Mono's
+        ''' WinForms, so both are raised on the thread that connected, one at a time like the
+        ''' packets.
         ''' </summary>
         Private Function Reconnect() As Boolean
             _State = InSimState.Disconnected
             _Client.Close()
-            ' Form1 shows a message box for each; two built at once on two threads break Mono's
-            ' X connection, so these are raised one at a time like the packets.
             SyncLock Dispatching
-                RaiseEvent ConnectionLost()
+                _Connector.Send(Sub(state) RaiseEvent ConnectionLost(), Nothing)
             End SyncLock
             For attempt As Integer = 1 To _Settings.ReconnectTries
                 Thread.Sleep(1000)
@@ -233,7 +236,7 @@ Namespace InSim
                 Try
                     Open()
                     SyncLock Dispatching
-                        If Not _Closing Then RaiseEvent Reconnected()
+                        If Not _Closing Then _Connector.Send(Sub(state) RaiseEvent Reconnected(), Nothing)
                     End SyncLock
                     Return True
                 Catch ex As UnableToConnectToInSimException
