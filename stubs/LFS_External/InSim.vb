@@ -1,6 +1,6 @@
 ' Stand-in for the InSim/OutGauge client library: the InSim connection that Form1 opens to the
 ' game, with the settings, requests and events that Form1 uses. It speaks InSim 4 over TCP with
-' InSim 4's packet layouts and raises each packet's event on its own receive thread.
+' InSim 4's packet layouts and raises its events on the thread that connected, one at a time.
 Namespace InSim.Flags
 
     <System.Flags()> _
@@ -186,9 +186,11 @@ Namespace InSim
                 Dim packet As Byte() = ReadPacket()
                 If packet IsNot Nothing Then
                     ' Form1 connects twice and keeps its lists without locks, so the packets of
-                    ' all connections are handed over one at a time.
+                    ' all connections are handed over one at a time. Form1 connects before its
+                    ' window exists, when Mono's Invoke would run Form1's handlers again on this
+                    ' thread, without end; so they run on the thread that connected.
                     SyncLock Dispatching
-                        Dispatch(packet)
+                        _Connector.Send(Sub(state) Dispatch(packet), Nothing)
                     End SyncLock
                 ElseIf _Closing OrElse Not Reconnect() Then
                     Return
@@ -219,10 +221,7 @@ Namespace InSim
 
         ''' <summary>
         ''' Raises ConnectionLost, then tries the settings' number of times, a second apart, to
-        ''' connect again; raises Reconnected when one succeeds. Form1 shows a message box for
-        ''' each, and a message box shown off the thread that runs the forms breaks Mono's
-        ''' WinForms, so both are raised on the thread that connected, one at a time like the
-        ''' packets.
+        ''' connect again; raises Reconnected when one succeeds. Both are raised like the packets.
         ''' </summary>
         Private Function Reconnect() As Boolean
             _State = InSimState.Disconnected
