@@ -270,6 +270,7 @@ Public Class Form1
             newVehicle.tyre_FR = NPL.Tyre_FR
             newVehicle.tyre_RL = NPL.Tyre_RL
             newVehicle.tyre_RR = NPL.Tyre_RR
+            newVehicle.H_TRes = NPL.H_TRes
             Me.Vehicles.Add(newVehicle)
         End If
         Return False
@@ -281,8 +282,8 @@ Public Class Form1
                 Return i
             End If
         Next
-        ' When no entry matches, the result is 0, the same value as a match on the first entry.
-        Return Nothing
+        ' When no entry matches, the result is -1.
+        Return -1
     End Function
 
     Function GetPlyIdx(ByVal PLID As Integer) As Integer
@@ -291,8 +292,8 @@ Public Class Form1
                 Return i
             End If
         Next
-        ' When no entry matches, the result is 0, the same value as a match on the first entry.
-        Return Nothing
+        ' When no entry matches, the result is -1.
+        Return -1
     End Function
 
     Private Sub IS_MSO(ByVal MSO As Packets.IS_MSO)
@@ -329,6 +330,7 @@ Public Class Form1
     End Sub
 
     Private Sub IS_TOC(ByVal TOC As Packets.IS_TOC)
+        If GetPlyIdx(TOC.PLID) = -1 Then Return
         Me.Vehicles(GetPlyIdx(TOC.PLID)).UNID = TOC.NewUCID
         Me.Vehicles(GetPlyIdx(TOC.PLID)).PLID = TOC.PLID
     End Sub
@@ -629,7 +631,7 @@ Public Class Form1
         Else
             ' Each split replaces LapTime. For example, STime 45120 shows as "0:45:12".
             LapTime = Milli2HMS(SPX.STime)
-            update_lblscreen3("Fastest Lap: " & LapTime)
+            update_lblscreen3("Time: " & LapTime)
             Select Case combobox1.SelectedIndex
                 Case 0
                     speedoutput2 = String.Empty
@@ -1096,9 +1098,9 @@ Public Class Form1
     ' Additional Functions:
     Private Sub Form1_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         ' postrace decides the whole path. With LFS running, settings load, OutGauge starts
-        ' listening and InSim starts again. Without LFS, only the settings load. OutGauge is
-        ' started only here, so if LFS is launched after the form opens, the timer sets postrace
-        ' but no OutGauge packets arrive.
+        ' listening and InSim starts again if it is not connected. Without LFS, only the settings
+        ' load. OutGauge is started only here, so if LFS is launched after the form opens, the timer
+        ' sets postrace but no OutGauge packets arrive.
         Call LFSCheck()
         If postrace = True Then
             Call update_output(speedoutput2, speedoutput3, speedoutput4, speedoutput5, speedoutput6, speedoutput7, speedoutput8)
@@ -1130,7 +1132,7 @@ Public Class Form1
                 AddHandler OutGauge.OutGauge_Received, AddressOf OutGaugeData
 
                 OutGauge.Listen()
-                Call Start()
+                If Me._InSim.State <> InSim.InSimInterface.InSimState.Connected Then Call Start()
 
                 Call update_output(speedoutput2, speedoutput3, speedoutput4, speedoutput5, speedoutput6, speedoutput7, speedoutput8)
             Catch ex As Exception
@@ -1351,7 +1353,7 @@ Public Class Form1
         ' again.
         Try
             If Me.InvokeRequired() Then
-                Dim in_object() As Object = {DBNull.Value}
+                Dim in_object() As Object = {text1, text2, text3, text4, text5, text6, text7}
                 Me.Invoke(New OutputUpdateHandler(AddressOf update_output), in_object)
                 Return
             End If
@@ -1665,8 +1667,8 @@ Public Class Form1
     Private Delegate Sub LapHandler(ByVal packet As Packets.IS_LAP)
     Private Delegate Sub TimeTextHandler(ByVal text As String)
     Private Delegate Sub NameTextHandler(ByVal text As String)
-    Private Delegate Sub OutputUpdateHandler(ByVal text1 As String, ByVal text2 As String, ByVal text3 As String, ByVal value4 As Integer, _
-                                             ByVal value5 As Integer, ByVal text6 As String, ByVal text7 As String)
+    Private Delegate Sub OutputUpdateHandler(ByVal text1 As String, ByVal text2 As String, ByVal text3 As String, ByVal text4 As String, _
+                                             ByVal text5 As String, ByVal text6 As String, ByVal text7 As String)
     Private Delegate Sub RstHandler(ByVal packet As Packets.IS_RST)
     Private Delegate Sub OutputUpdateRelay(ByVal text1 As String, ByVal text2 As String, ByVal text3 As String, ByVal value4 As Integer, _
                                            ByVal value5 As Integer, ByVal text6 As String, ByVal text7 As String)

@@ -185,10 +185,10 @@ Namespace InSim
             Do
                 Dim packet As Byte() = ReadPacket()
                 If packet IsNot Nothing Then
-                    ' Form1 connects twice and keeps its lists without locks, so the packets of
-                    ' all connections are handed over one at a time. Form1 connects before its
-                    ' window exists, when Mono's Invoke would run Form1's handlers again on this
-                    ' thread, without end; so they run on the thread that connected.
+                    ' Form1 keeps its lists without locks, so the packets of all connections
+                    ' are handed over one at a time. Form1 connects before its window exists,
+                    ' when Mono's Invoke would run Form1's handlers again on this thread, without
+                    ' end; so they run on the thread that connected.
                     SyncLock Dispatching
                         _Connector.Send(Sub(state) Dispatch(packet), Nothing)
                     End SyncLock

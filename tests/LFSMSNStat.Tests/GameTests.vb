@@ -18,7 +18,7 @@ Public Class GameTests
         Form = Ui.Open("2,0,0,0,0,0,0")
         Shows("Track: BL1")
         Assert.Contains("Messenger status: Track: BL1" & Environment.NewLine, Ui.Messenger.ToString())
-        Assert.True(Ui.WaitFor(Function() Game.Count("IS_ISI from MSNStat, prefix !, interval 500, flags 40") = 2))
+        Assert.Equal(1, Game.Count("IS_ISI from MSNStat, prefix !, interval 500, flags 40"))
         Assert.True(Ui.WaitFor(Function() Game.Count("IS_TINY request 13") > 0 AndAlso Game.Count("IS_TINY request 14") > 0 _
                                           AndAlso Game.Count("IS_TINY request 19") > 0))
         Assert.True(Ui.WaitFor(Function() Connections() = "3 ann Ann" AndAlso Vehicles() = "5 3 Ann  XRT"))
