@@ -31,13 +31,13 @@ Public Class Form1
     Dim Torque As Object
     Dim Gear As Object
     Dim FuelLeft As Object
-    Dim fastestlapper As String
-    Dim host As String
+    Dim hostName As String
+    Dim trackName As String
     ''' <summary>
     ''' True while a process named LFS was found at the last check. update_output publishes only
     ''' when it is True.
     ''' </summary>
-    Dim postrace As Boolean = False
+    Dim lfsRunning As Boolean = False
     ''' <summary>
     ''' speedoutput2 to speedoutput8 hold the text for combobox1 to combobox7 in that order.
     ''' speedoutput1 holds the OutGauge time and is not part of the status string.
@@ -385,9 +385,9 @@ Public Class Form1
                 Case 1
                     speedoutput2 = "Character: " & character
                 Case 2
-                    speedoutput2 = "Track: " & host
+                    speedoutput2 = "Track: " & trackName
                 Case 3
-                    speedoutput2 = "Host: " & fastestlapper
+                    speedoutput2 = "Host: " & hostName
                 Case 4
                     speedoutput2 = "Speed: " & Speed & "mph"
                 Case 5
@@ -406,9 +406,9 @@ Public Class Form1
                 Case 1
                     speedoutput3 = "Character: " & character
                 Case 2
-                    speedoutput3 = "Track: " & host
+                    speedoutput3 = "Track: " & trackName
                 Case 3
-                    speedoutput3 = "Host: " & fastestlapper
+                    speedoutput3 = "Host: " & hostName
                 Case 4
                     speedoutput3 = "Speed: " & Speed & "mph"
                 Case 5
@@ -427,9 +427,9 @@ Public Class Form1
                 Case 1
                     speedoutput4 = "Character: " & character
                 Case 2
-                    speedoutput4 = "Track: " & host
+                    speedoutput4 = "Track: " & trackName
                 Case 3
-                    speedoutput4 = "Host: " & fastestlapper
+                    speedoutput4 = "Host: " & hostName
                 Case 4
                     speedoutput4 = "Speed: " & Speed & "mph"
                 Case 5
@@ -448,9 +448,9 @@ Public Class Form1
                 Case 1
                     speedoutput5 = "Character: " & character
                 Case 2
-                    speedoutput5 = "Track: " & host
+                    speedoutput5 = "Track: " & trackName
                 Case 3
-                    speedoutput5 = "Host: " & fastestlapper
+                    speedoutput5 = "Host: " & hostName
                 Case 4
                     speedoutput5 = "Speed: " & Speed & "mph"
                 Case 5
@@ -469,9 +469,9 @@ Public Class Form1
                 Case 1
                     speedoutput6 = "Character: " & character
                 Case 2
-                    speedoutput6 = "Track: " & host
+                    speedoutput6 = "Track: " & trackName
                 Case 3
-                    speedoutput6 = "Host: " & fastestlapper
+                    speedoutput6 = "Host: " & hostName
                 Case 4
                     speedoutput6 = "Speed: " & Speed & "mph"
                 Case 5
@@ -490,9 +490,9 @@ Public Class Form1
                 Case 1
                     speedoutput7 = "Character: " & character
                 Case 2
-                    speedoutput7 = "Track: " & host
+                    speedoutput7 = "Track: " & trackName
                 Case 3
-                    speedoutput7 = "Host: " & fastestlapper
+                    speedoutput7 = "Host: " & hostName
                 Case 4
                     speedoutput7 = "Speed: " & Speed & "mph"
                 Case 5
@@ -511,9 +511,9 @@ Public Class Form1
                 Case 1
                     speedoutput8 = "Character: " & character
                 Case 2
-                    speedoutput8 = "Track: " & host
+                    speedoutput8 = "Track: " & trackName
                 Case 3
-                    speedoutput8 = "Host: " & fastestlapper
+                    speedoutput8 = "Host: " & hostName
                 Case 4
                     speedoutput8 = "Speed: " & Speed & "mph"
                 Case 5
@@ -525,7 +525,7 @@ Public Class Form1
                 Case 8
                     speedoutput8 = "Fastest Lap: " & FastestLap
             End Select
-            ' The ISM reply refreshes fastestlapper in IS_ISM only after it arrives. Until the
+            ' The ISM reply refreshes hostName in IS_ISM only after it arrives. Until the
             ' next rebuild, the "Host" slot built above keeps the earlier value.
             Me._InSim.Request_ISM_MutliplayerInfo()
             Call update_output(speedoutput2, speedoutput3, speedoutput4, speedoutput5, speedoutput6, speedoutput7, speedoutput8)
@@ -638,9 +638,9 @@ Public Class Form1
                 Case 1
                     speedoutput2 = "Character: " & character
                 Case 2
-                    speedoutput2 = "Track: " & host
+                    speedoutput2 = "Track: " & trackName
                 Case 3
-                    speedoutput2 = "Host: " & fastestlapper
+                    speedoutput2 = "Host: " & hostName
                 Case 4
                     speedoutput2 = "Speed: " & Speed & "mph"
                 Case 5
@@ -659,9 +659,9 @@ Public Class Form1
                 Case 1
                     speedoutput3 = "Character: " & character
                 Case 2
-                    speedoutput3 = "Track: " & host
+                    speedoutput3 = "Track: " & trackName
                 Case 3
-                    speedoutput3 = "Host: " & fastestlapper
+                    speedoutput3 = "Host: " & hostName
                 Case 4
                     speedoutput3 = "Speed: " & Speed & "mph"
                 Case 5
@@ -680,9 +680,9 @@ Public Class Form1
                 Case 1
                     speedoutput4 = "Character: " & character
                 Case 2
-                    speedoutput4 = "Track: " & host
+                    speedoutput4 = "Track: " & trackName
                 Case 3
-                    speedoutput4 = "Host: " & fastestlapper
+                    speedoutput4 = "Host: " & hostName
                 Case 4
                     speedoutput4 = "Speed: " & Speed & "mph"
                 Case 5
@@ -701,9 +701,9 @@ Public Class Form1
                 Case 1
                     speedoutput5 = "Character: " & character
                 Case 2
-                    speedoutput5 = "Track: " & host
+                    speedoutput5 = "Track: " & trackName
                 Case 3
-                    speedoutput5 = "Host: " & fastestlapper
+                    speedoutput5 = "Host: " & hostName
                 Case 4
                     speedoutput5 = "Speed: " & Speed & "mph"
                 Case 5
@@ -722,9 +722,9 @@ Public Class Form1
                 Case 1
                     speedoutput6 = "Character: " & character
                 Case 2
-                    speedoutput6 = "Track: " & host
+                    speedoutput6 = "Track: " & trackName
                 Case 3
-                    speedoutput6 = "Host: " & fastestlapper
+                    speedoutput6 = "Host: " & hostName
                 Case 4
                     speedoutput6 = "Speed: " & Speed & "mph"
                 Case 5
@@ -743,9 +743,9 @@ Public Class Form1
                 Case 1
                     speedoutput7 = "Character: " & character
                 Case 2
-                    speedoutput7 = "Track: " & host
+                    speedoutput7 = "Track: " & trackName
                 Case 3
-                    speedoutput7 = "Host: " & fastestlapper
+                    speedoutput7 = "Host: " & hostName
                 Case 4
                     speedoutput7 = "Speed: " & Speed & "mph"
                 Case 5
@@ -764,9 +764,9 @@ Public Class Form1
                 Case 1
                     speedoutput8 = "Character: " & character
                 Case 2
-                    speedoutput8 = "Track: " & host
+                    speedoutput8 = "Track: " & trackName
                 Case 3
-                    speedoutput8 = "Host: " & fastestlapper
+                    speedoutput8 = "Host: " & hostName
                 Case 4
                     speedoutput8 = "Speed: " & Speed & "mph"
                 Case 5
@@ -834,10 +834,10 @@ Public Class Form1
 
     Private Sub IS_ISM(ByVal ISM As Packets.IS_ISM)
         ' Replace is case-sensitive and removes every occurrence, so only these exact spellings
-        ' are stripped from HName. What remains becomes fastestlapper, which the "Host" slot
+        ' are stripped from HName. What remains becomes hostName, which the "Host" slot
         ' shows.
         If ISM.Host.ToString.Length < 1 Then
-            fastestlapper = "Offline"
+            hostName = "Offline"
         Else
             ' The Object locals make each Replace a late-bound call, which relies on Option Strict
             ' Off.
@@ -852,7 +852,7 @@ Public Class Form1
             Dim workingdir As Object = homepath.Replace("Working Folder", "")
             Dim pmission As Object = workingdir.Replace("Path Datafiles", "")
 
-            fastestlapper = pmission
+            hostName = pmission
         End If
     End Sub
 
@@ -881,13 +881,13 @@ Public Class Form1
             Return
         End Try
 
-        ' A race start sets the lap fields to "NA" and takes host from the RST track name before
-        ' all seven slots are rebuilt.
+        ' A race start sets the lap fields to "NA" and takes trackName from the RST track name
+        ' before all seven slots are rebuilt.
         Lap = "NA"
         laps = "Fastest Lap:  "
         LapTime = "NA"
         FastestLap = "NA"
-        host = RST.Track
+        trackName = RST.Track
 
         Select Case combobox1.SelectedIndex
             Case 0
@@ -895,9 +895,9 @@ Public Class Form1
             Case 1
                 speedoutput2 = "Character: " & character
             Case 2
-                speedoutput2 = "Track: " & host
+                speedoutput2 = "Track: " & trackName
             Case 3
-                speedoutput2 = "Host: " & fastestlapper
+                speedoutput2 = "Host: " & hostName
             Case 4
                 speedoutput2 = "Speed: " & Speed & "mph"
             Case 5
@@ -916,9 +916,9 @@ Public Class Form1
             Case 1
                 speedoutput3 = "Character: " & character
             Case 2
-                speedoutput3 = "Track: " & host
+                speedoutput3 = "Track: " & trackName
             Case 3
-                speedoutput3 = "Host: " & fastestlapper
+                speedoutput3 = "Host: " & hostName
             Case 4
                 speedoutput3 = "Speed: " & Speed & "mph"
             Case 5
@@ -937,9 +937,9 @@ Public Class Form1
             Case 1
                 speedoutput4 = "Character: " & character
             Case 2
-                speedoutput4 = "Track: " & host
+                speedoutput4 = "Track: " & trackName
             Case 3
-                speedoutput4 = "Host: " & fastestlapper
+                speedoutput4 = "Host: " & hostName
             Case 4
                 speedoutput4 = "Speed: " & Speed & "mph"
             Case 5
@@ -958,9 +958,9 @@ Public Class Form1
             Case 1
                 speedoutput5 = "Character: " & character
             Case 2
-                speedoutput5 = "Track: " & host
+                speedoutput5 = "Track: " & trackName
             Case 3
-                speedoutput5 = "Host: " & fastestlapper
+                speedoutput5 = "Host: " & hostName
             Case 4
                 speedoutput5 = "Speed: " & Speed & "mph"
             Case 5
@@ -979,9 +979,9 @@ Public Class Form1
             Case 1
                 speedoutput6 = "Character: " & character
             Case 2
-                speedoutput6 = "Track: " & host
+                speedoutput6 = "Track: " & trackName
             Case 3
-                speedoutput6 = "Host: " & fastestlapper
+                speedoutput6 = "Host: " & hostName
             Case 4
                 speedoutput6 = "Speed: " & Speed & "mph"
             Case 5
@@ -1000,9 +1000,9 @@ Public Class Form1
             Case 1
                 speedoutput7 = "Character: " & character
             Case 2
-                speedoutput7 = "Track: " & host
+                speedoutput7 = "Track: " & trackName
             Case 3
-                speedoutput7 = "Host: " & fastestlapper
+                speedoutput7 = "Host: " & hostName
             Case 4
                 speedoutput7 = "Speed: " & Speed & "mph"
             Case 5
@@ -1021,9 +1021,9 @@ Public Class Form1
             Case 1
                 speedoutput8 = "Character: " & character
             Case 2
-                speedoutput8 = "Track: " & host
+                speedoutput8 = "Track: " & trackName
             Case 3
-                speedoutput8 = "Host: " & fastestlapper
+                speedoutput8 = "Host: " & hostName
             Case 4
                 speedoutput8 = "Speed: " & Speed & "mph"
             Case 5
@@ -1097,12 +1097,12 @@ Public Class Form1
 
     ' Additional Functions:
     Private Sub Form1_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
-        ' postrace decides the whole path. With LFS running, settings load, OutGauge starts
+        ' lfsRunning decides the whole path. With LFS running, settings load, OutGauge starts
         ' listening and InSim starts again if it is not connected. Without LFS, only the settings
         ' load. OutGauge is started only here, so if LFS is launched after the form opens, the timer
-        ' sets postrace but no OutGauge packets arrive.
+        ' sets lfsRunning but no OutGauge packets arrive.
         Call LFSCheck()
-        If postrace = True Then
+        If lfsRunning = True Then
             Call update_output(speedoutput2, speedoutput3, speedoutput4, speedoutput5, speedoutput6, speedoutput7, speedoutput8)
             Try
                 If System.IO.File.Exists(Application.StartupPath & "\MSN_Settings.txt") Then
@@ -1162,9 +1162,9 @@ Public Class Form1
         ' is running.
         lfsprocess = Process.GetProcessesByName("LFS")
         If lfsprocess.Length > 0 Then
-            postrace = True
+            lfsRunning = True
         Else
-            postrace = False
+            lfsRunning = False
         End If
     End Sub
 
@@ -1202,9 +1202,9 @@ Public Class Form1
             Case 1
                 speedoutput2 = "Character: " & character
             Case 2
-                speedoutput2 = "Track: " & host
+                speedoutput2 = "Track: " & trackName
             Case 3
-                speedoutput2 = "Host: " & fastestlapper
+                speedoutput2 = "Host: " & hostName
             Case 4
                 speedoutput2 = "Speed: " & Speed & "mph"
             Case 5
@@ -1223,9 +1223,9 @@ Public Class Form1
             Case 1
                 speedoutput3 = "Character: " & character
             Case 2
-                speedoutput3 = "Track: " & host
+                speedoutput3 = "Track: " & trackName
             Case 3
-                speedoutput3 = "Host: " & fastestlapper
+                speedoutput3 = "Host: " & hostName
             Case 4
                 speedoutput3 = "Speed: " & Speed & "mph"
             Case 5
@@ -1244,9 +1244,9 @@ Public Class Form1
             Case 1
                 speedoutput4 = "Character: " & character
             Case 2
-                speedoutput4 = "Track: " & host
+                speedoutput4 = "Track: " & trackName
             Case 3
-                speedoutput4 = "Host: " & fastestlapper
+                speedoutput4 = "Host: " & hostName
             Case 4
                 speedoutput4 = "Speed: " & Speed & "mph"
             Case 5
@@ -1265,9 +1265,9 @@ Public Class Form1
             Case 1
                 speedoutput5 = "Character: " & character
             Case 2
-                speedoutput5 = "Track: " & host
+                speedoutput5 = "Track: " & trackName
             Case 3
-                speedoutput5 = "Host: " & fastestlapper
+                speedoutput5 = "Host: " & hostName
             Case 4
                 speedoutput5 = "Speed: " & Speed & "mph"
             Case 5
@@ -1286,9 +1286,9 @@ Public Class Form1
             Case 1
                 speedoutput6 = "Character: " & character
             Case 2
-                speedoutput6 = "Track: " & host
+                speedoutput6 = "Track: " & trackName
             Case 3
-                speedoutput6 = "Host: " & fastestlapper
+                speedoutput6 = "Host: " & hostName
             Case 4
                 speedoutput6 = "Speed: " & Speed & "mph"
             Case 5
@@ -1307,9 +1307,9 @@ Public Class Form1
             Case 1
                 speedoutput7 = "Character: " & character
             Case 2
-                speedoutput7 = "Track: " & host
+                speedoutput7 = "Track: " & trackName
             Case 3
-                speedoutput7 = "Host: " & fastestlapper
+                speedoutput7 = "Host: " & hostName
             Case 4
                 speedoutput7 = "Speed: " & Speed & "mph"
             Case 5
@@ -1328,9 +1328,9 @@ Public Class Form1
             Case 1
                 speedoutput8 = "Character: " & character
             Case 2
-                speedoutput8 = "Track: " & host
+                speedoutput8 = "Track: " & trackName
             Case 3
-                speedoutput8 = "Host: " & fastestlapper
+                speedoutput8 = "Host: " & hostName
             Case 4
                 speedoutput8 = "Speed: " & Speed & "mph"
             Case 5
@@ -1362,7 +1362,7 @@ Public Class Form1
         End Try
         ' Output goes out only while an LFS process was found at the last check. Otherwise the
         ' form only shows "LFS not detected.".
-        If postrace = True Then
+        If lfsRunning = True Then
             ' Slots are joined with no separator, so "Character: XRT" and "Track: BL1" become
             ' "Character: XRTTrack: BL1". An empty slot adds nothing. The same string goes to the
             ' status call and to lbloutput.
@@ -1393,10 +1393,10 @@ Public Class Form1
     End Function
 
     ''' <summary>
-    ''' Timer1 ticks every 1000 ms, so postrace follows LFS starting or exiting within about a
+    ''' Timer1 ticks every 1000 ms, so lfsRunning follows LFS starting or exiting within about a
     ''' second.
     ''' </summary>
-    Private Sub PostraceChecker(ByVal sender As Object, ByVal e As System.EventArgs) Handles Timer1.Tick
+    Private Sub Timer1_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles Timer1.Tick
         Call LFSCheck()
     End Sub
 
@@ -1407,9 +1407,9 @@ Public Class Form1
             Case 1
                 speedoutput2 = "Character: " & character
             Case 2
-                speedoutput2 = "Track: " & host
+                speedoutput2 = "Track: " & trackName
             Case 3
-                speedoutput2 = "Host: " & fastestlapper
+                speedoutput2 = "Host: " & hostName
             Case 4
                 speedoutput2 = "Speed: " & Speed & "mph"
             Case 5
@@ -1434,9 +1434,9 @@ Public Class Form1
             Case 1
                 speedoutput3 = "Character: " & character
             Case 2
-                speedoutput3 = "Track: " & host
+                speedoutput3 = "Track: " & trackName
             Case 3
-                speedoutput3 = "Host: " & fastestlapper
+                speedoutput3 = "Host: " & hostName
             Case 4
                 speedoutput3 = "Speed: " & Speed & "mph"
             Case 5
@@ -1459,9 +1459,9 @@ Public Class Form1
             Case 1
                 speedoutput4 = "Character: " & character
             Case 2
-                speedoutput4 = "Track: " & host
+                speedoutput4 = "Track: " & trackName
             Case 3
-                speedoutput4 = "Host: " & fastestlapper
+                speedoutput4 = "Host: " & hostName
             Case 4
                 speedoutput4 = "Speed: " & Speed & "mph"
             Case 5
@@ -1484,9 +1484,9 @@ Public Class Form1
             Case 1
                 speedoutput5 = "Character: " & character
             Case 2
-                speedoutput5 = "Track: " & host
+                speedoutput5 = "Track: " & trackName
             Case 3
-                speedoutput5 = "Host: " & fastestlapper
+                speedoutput5 = "Host: " & hostName
             Case 4
                 speedoutput5 = "Speed: " & Speed & "mph"
             Case 5
@@ -1510,9 +1510,9 @@ Public Class Form1
             Case 1
                 speedoutput6 = "Character: " & character
             Case 2
-                speedoutput6 = "Track: " & host
+                speedoutput6 = "Track: " & trackName
             Case 3
-                speedoutput6 = "Host: " & fastestlapper
+                speedoutput6 = "Host: " & hostName
             Case 4
                 speedoutput6 = "Speed: " & Speed & "mph"
             Case 5
@@ -1536,9 +1536,9 @@ Public Class Form1
             Case 1
                 speedoutput7 = "Character: " & character
             Case 2
-                speedoutput7 = "Track: " & host
+                speedoutput7 = "Track: " & trackName
             Case 3
-                speedoutput7 = "Host: " & fastestlapper
+                speedoutput7 = "Host: " & hostName
             Case 4
                 speedoutput7 = "Speed: " & Speed & "mph"
             Case 5
@@ -1561,9 +1561,9 @@ Public Class Form1
             Case 1
                 speedoutput8 = "Character: " & character
             Case 2
-                speedoutput8 = "Track: " & host
+                speedoutput8 = "Track: " & trackName
             Case 3
-                speedoutput8 = "Host: " & fastestlapper
+                speedoutput8 = "Host: " & hostName
             Case 4
                 speedoutput8 = "Speed: " & Speed & "mph"
             Case 5
