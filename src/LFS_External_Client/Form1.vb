@@ -298,8 +298,7 @@ Public Class Form1
 
     Private Sub IS_MSO(ByVal MSO As Packets.IS_MSO)
         If Me.InvokeRequired() Then
-            Dim in_object As Object = MSO
-            Me.Invoke(New MsoHandler(AddressOf IS_MSO), New Object() {in_object})
+            Me.Invoke(New MsoHandler(AddressOf IS_MSO), New Object() {MSO})
         End If
     End Sub
 
@@ -348,7 +347,7 @@ Public Class Form1
     End Sub
 
     Private Sub IS_NPL(ByVal NPL As Packets.IS_NPL)
-        Dim results As Boolean = UpdateVehicleTracker(NPL)
+        Call UpdateVehicleTracker(NPL)
     End Sub
 
     ''' <summary>
@@ -357,8 +356,7 @@ Public Class Form1
     ''' </summary>
     Private Sub IS_LAP(ByVal LapPacket As Packets.IS_LAP)
         If Me.InvokeRequired() Then
-            Dim in_object As Object = LapPacket
-            Me.Invoke(New LapHandler(AddressOf IS_LAP), New Object() {in_object})
+            Me.Invoke(New LapHandler(AddressOf IS_LAP), New Object() {LapPacket})
         Else
             ' For example, LapsDone 3 gives Lap 3 and laps 4, and Label6 reads "Current Lap: 4".
             laps = LapPacket.LapsDone + 1
@@ -538,8 +536,7 @@ Public Class Form1
     ''' </summary>
     Private Sub update_lblscreen1(ByVal text As String)
         If Me.InvokeRequired() Then
-            Dim in_object As Object = text
-            Me.Invoke(New NameTextHandler(AddressOf update_lblscreen1), New Object() {in_object})
+            Me.Invoke(New NameTextHandler(AddressOf update_lblscreen1), New Object() {text})
         Else
             Me.Label6.Text = text
             Me._InSim.Request_ISM_MutliplayerInfo()
@@ -549,8 +546,7 @@ Public Class Form1
 
     Private Sub update_lblscreen2(ByVal text As String)
         If Me.InvokeRequired() Then
-            Dim in_object As Object = text
-            Me.Invoke(New CarTextHandler(AddressOf update_lblscreen2), New Object() {in_object})
+            Me.Invoke(New CarTextHandler(AddressOf update_lblscreen2), New Object() {text})
         Else
             Me.Label5.Text = text
             Me._InSim.Request_ISM_MutliplayerInfo()
@@ -560,8 +556,7 @@ Public Class Form1
 
     Private Sub update_lblscreen3(ByVal text As String)
         If Me.InvokeRequired() Then
-            Dim in_object As Object = text
-            Me.Invoke(New PlayerTextHandler(AddressOf update_lblscreen3), New Object() {in_object})
+            Me.Invoke(New PlayerTextHandler(AddressOf update_lblscreen3), New Object() {text})
         Else
             Me.Label2.Text = text
             Me._InSim.Request_ISM_MutliplayerInfo()
@@ -571,8 +566,7 @@ Public Class Form1
 
     Private Sub update_lblscreen4(ByVal text As String)
         If Me.InvokeRequired() Then
-            Dim in_object As Object = text
-            Me.Invoke(New TimeTextHandler(AddressOf update_lblscreen4), New Object() {in_object})
+            Me.Invoke(New TimeTextHandler(AddressOf update_lblscreen4), New Object() {text})
         Else
             Me.Label4.Text = text
             Me._InSim.Request_ISM_MutliplayerInfo()
@@ -626,8 +620,7 @@ Public Class Form1
 
     Private Sub IS_SPX(ByVal SPX As Packets.IS_SPX)
         If Me.InvokeRequired() Then
-            Dim in_object As Object = SPX
-            Me.Invoke(New SpxHandler(AddressOf IS_SPX), New Object() {in_object})
+            Me.Invoke(New SpxHandler(AddressOf IS_SPX), New Object() {SPX})
         Else
             ' Each split replaces LapTime. For example, STime 45120 shows as "0:45:12".
             LapTime = Milli2HMS(SPX.STime)
@@ -839,20 +832,9 @@ Public Class Form1
         If ISM.Host.ToString.Length < 1 Then
             hostName = "Offline"
         Else
-            ' The Object locals make each Replace a late-bound call, which relies on Option Strict
-            ' Off.
-            Dim state As Object = ISM.HName
-            Dim op As Object = state.Replace("Game Mode", "")
-            Dim th As Object = op.Replace("Track", "")
-            Dim dk As Object = th.Replace("View Mode", "")
-            Dim entries As Object = dk.Replace("Entries", "")
-            Dim Cars As Object = entries.Replace("Cars", "")
-            Dim demo As Object = Cars.Replace("Demo Mode", "")
-            Dim homepath As Object = demo.Replace("Ver Dir", "")
-            Dim workingdir As Object = homepath.Replace("Working Folder", "")
-            Dim pmission As Object = workingdir.Replace("Path Datafiles", "")
-
-            hostName = pmission
+            hostName = ISM.HName.Replace("Game Mode", "").Replace("Track", "").Replace("View Mode", "") _
+                .Replace("Entries", "").Replace("Cars", "").Replace("Demo Mode", "").Replace("Ver Dir", "") _
+                .Replace("Working Folder", "").Replace("Path Datafiles", "")
         End If
     End Sub
 
@@ -873,8 +855,7 @@ Public Class Form1
         ' UI thread is also caught here, and the packet is dropped.
         Try
             If Me.InvokeRequired() Then
-                Dim in_object As Object = RST
-                Me.Invoke(New RstHandler(AddressOf IS_RST), New Object() {in_object})
+                Me.Invoke(New RstHandler(AddressOf IS_RST), New Object() {RST})
                 Return
             End If
         Catch ex As Exception
@@ -1125,9 +1106,8 @@ Public Class Form1
                     Call SaveTextToFile(Application.StartupPath & "\MSN_Settings.txt")
                 End If
 
-                ' This port must match the OutGauge port set in LFS. 35555 fits in UInt16, whose
-                ' maximum is 65535.
-                Dim port As UInt16 = CUShort(35555)
+                ' This port must match the OutGauge port set in LFS.
+                Dim port As UInt16 = 35555
                 OutGauge = New LFS_External.OutGauge.OutGaugeInterface(port)
                 AddHandler OutGauge.OutGauge_Received, AddressOf OutGaugeData
 
@@ -1175,8 +1155,7 @@ Public Class Form1
     Private Sub OutGaugeData(ByVal Data As Packets.OutGaugePack)
         Try
             If Me.InvokeRequired() Then
-                Dim in_object As Object = Data
-                Me.Invoke(New OutGaugeHandler(AddressOf OutGaugeData), New Object() {in_object})
+                Me.Invoke(New OutGaugeHandler(AddressOf OutGaugeData), New Object() {Data})
                 Return
             End If
         Catch ex As Exception
@@ -1184,11 +1163,9 @@ Public Class Form1
         End Try
         ' OutGauge Fuel is a fraction from 0 to 1, so 0.453 becomes "45.3" and is shown in the
         ' "Speed" slot.
-        Dim fuelpreviously As Object = Speed
-
         Speed = FormatNumber(Data.Fuel * 100, 1)
         Dim laptimepreviously As Object = character
-        character = Data.Car.ToString
+        character = Data.Car
         speedoutput1 = Data.Time
         ' When the car changes, the status is republished once with the old slot text before the
         ' rebuild below. The call at the end then publishes the new car.
@@ -1353,8 +1330,8 @@ Public Class Form1
         ' again.
         Try
             If Me.InvokeRequired() Then
-                Dim in_object() As Object = {text1, text2, text3, text4, text5, text6, text7}
-                Me.Invoke(New OutputUpdateHandler(AddressOf update_output), in_object)
+                Me.Invoke(New OutputUpdateHandler(AddressOf update_output), _
+                          New Object() {text1, text2, text3, text4, text5, text6, text7})
                 Return
             End If
         Catch ex As Exception
@@ -1586,15 +1563,12 @@ Public Class Form1
     ''' </summary>
     Public Function GetFileContents(ByVal FullPath As String) As String
 
-        Dim result As Object
         Dim i As Integer = -1
         Dim laphud As Object
-        Dim strContents As String
         Dim strLine As String
         Dim objReader As System.IO.StreamReader
 
-        strContents = FullPath
-        objReader = System.IO.File.OpenText(strContents)
+        objReader = System.IO.File.OpenText(FullPath)
         strLine = objReader.ReadLine
         Do Until strLine Is Nothing
             i = i + 1
@@ -1620,8 +1594,7 @@ Public Class Form1
         ' Requesting RST makes IS_RST rebuild all seven slots with the loaded layout and the
         ' current track.
         Me._InSim.Request_RST_RaceStart()
-        result = True
-        Return result
+        Return True
     End Function
 
     ''' <summary>
