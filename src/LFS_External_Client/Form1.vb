@@ -536,7 +536,7 @@ Public Class Form1
     ''' </summary>
     Private Sub update_lblscreen1(ByVal text As String)
         If Me.InvokeRequired() Then
-            Me.Invoke(New NameTextHandler(AddressOf update_lblscreen1), New Object() {text})
+            Me.Invoke(New LblScreen1Handler(AddressOf update_lblscreen1), New Object() {text})
         Else
             Me.Label6.Text = text
             Me._InSim.Request_ISM_MutliplayerInfo()
@@ -546,7 +546,7 @@ Public Class Form1
 
     Private Sub update_lblscreen2(ByVal text As String)
         If Me.InvokeRequired() Then
-            Me.Invoke(New CarTextHandler(AddressOf update_lblscreen2), New Object() {text})
+            Me.Invoke(New LblScreen2Handler(AddressOf update_lblscreen2), New Object() {text})
         Else
             Me.Label5.Text = text
             Me._InSim.Request_ISM_MutliplayerInfo()
@@ -556,7 +556,7 @@ Public Class Form1
 
     Private Sub update_lblscreen3(ByVal text As String)
         If Me.InvokeRequired() Then
-            Me.Invoke(New PlayerTextHandler(AddressOf update_lblscreen3), New Object() {text})
+            Me.Invoke(New LblScreen3Handler(AddressOf update_lblscreen3), New Object() {text})
         Else
             Me.Label2.Text = text
             Me._InSim.Request_ISM_MutliplayerInfo()
@@ -566,7 +566,7 @@ Public Class Form1
 
     Private Sub update_lblscreen4(ByVal text As String)
         If Me.InvokeRequired() Then
-            Me.Invoke(New TimeTextHandler(AddressOf update_lblscreen4), New Object() {text})
+            Me.Invoke(New LblScreen4Handler(AddressOf update_lblscreen4), New Object() {text})
         Else
             Me.Label4.Text = text
             Me._InSim.Request_ISM_MutliplayerInfo()
@@ -1164,12 +1164,12 @@ Public Class Form1
         ' OutGauge Fuel is a fraction from 0 to 1, so 0.453 becomes "45.3" and is shown in the
         ' "Speed" slot.
         Speed = FormatNumber(Data.Fuel * 100, 1)
-        Dim laptimepreviously As Object = character
+        Dim characterpreviously As Object = character
         character = Data.Car
         speedoutput1 = Data.Time
         ' When the car changes, the status is republished once with the old slot text before the
         ' rebuild below. The call at the end then publishes the new car.
-        If laptimepreviously = character Then
+        If characterpreviously = character Then
         Else
             Call update_output(speedoutput2, speedoutput3, speedoutput4, speedoutput5, speedoutput6, speedoutput7, speedoutput8)
         End If
@@ -1564,7 +1564,7 @@ Public Class Form1
     Public Function GetFileContents(ByVal FullPath As String) As String
 
         Dim i As Integer = -1
-        Dim laphud As Object
+        Dim indices As Object
         Dim strLine As String
         Dim objReader As System.IO.StreamReader
 
@@ -1580,17 +1580,17 @@ Public Class Form1
         Loop
         objReader.Close()
 
-        laphud = line(0).Split(",")
+        indices = line(0).Split(",")
 
-        ' laphud is late-bound, so each string element is converted to Integer on assignment. This
+        ' indices is late-bound, so each string element is converted to Integer on assignment. This
         ' relies on Option Strict Off.
-        combobox1.SelectedIndex = laphud(0)
-        combobox2.SelectedIndex = laphud(1)
-        combobox3.SelectedIndex = laphud(2)
-        combobox4.SelectedIndex = laphud(3)
-        combobox5.SelectedIndex = laphud(4)
-        combobox6.SelectedIndex = laphud(5)
-        combobox7.SelectedIndex = laphud(6)
+        combobox1.SelectedIndex = indices(0)
+        combobox2.SelectedIndex = indices(1)
+        combobox3.SelectedIndex = indices(2)
+        combobox4.SelectedIndex = indices(3)
+        combobox5.SelectedIndex = indices(4)
+        combobox6.SelectedIndex = indices(5)
+        combobox7.SelectedIndex = indices(6)
         ' Requesting RST makes IS_RST rebuild all seven slots with the loaded layout and the
         ' current track.
         Me._InSim.Request_RST_RaceStart()
@@ -1635,11 +1635,11 @@ Public Class Form1
     Private Delegate Sub OutGaugeHandler(ByVal packet As Packets.OutGaugePack)
     Private Delegate Sub MsoHandler(ByVal packet As Packets.IS_MSO)
     Private Delegate Sub SpxHandler(ByVal packet As Packets.IS_SPX)
-    Private Delegate Sub CarTextHandler(ByVal text As String)
-    Private Delegate Sub PlayerTextHandler(ByVal text As String)
+    Private Delegate Sub LblScreen2Handler(ByVal text As String)
+    Private Delegate Sub LblScreen3Handler(ByVal text As String)
     Private Delegate Sub LapHandler(ByVal packet As Packets.IS_LAP)
-    Private Delegate Sub TimeTextHandler(ByVal text As String)
-    Private Delegate Sub NameTextHandler(ByVal text As String)
+    Private Delegate Sub LblScreen4Handler(ByVal text As String)
+    Private Delegate Sub LblScreen1Handler(ByVal text As String)
     Private Delegate Sub OutputUpdateHandler(ByVal text1 As String, ByVal text2 As String, ByVal text3 As String, ByVal text4 As String, _
                                              ByVal text5 As String, ByVal text6 As String, ByVal text7 As String)
     Private Delegate Sub RstHandler(ByVal packet As Packets.IS_RST)
