@@ -3,8 +3,8 @@
 ' standard output instead.
 Module WindowApi
 
-    Public Sub VeryludicrousShutdown(ByVal category As String, ByVal status As String, ByVal artist As String, _
-                                     ByVal album As String, ByVal contentId As String, ByVal format As String, ByVal show As Boolean)
+    Public Sub SetMessengerStatus(ByVal category As String, ByVal status As String, ByVal artist As String, _
+                                  ByVal album As String, ByVal contentId As String, ByVal format As String, ByVal show As Boolean)
         If show Then
             Console.WriteLine("Messenger status: " & status)
         Else

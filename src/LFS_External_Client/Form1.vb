@@ -79,7 +79,7 @@ Public Class Form1
     Private Sub Form1_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         Me._InSim.Close()
         Call SaveTextToFile(Application.StartupPath & "\MSN_Settings.txt")
-        WindowApi.VeryludicrousShutdown("!carinfo", String.Empty, String.Empty, String.Empty, Nothing, "!carinfo", False)
+        WindowApi.SetMessengerStatus("!carinfo", String.Empty, String.Empty, String.Empty, Nothing, "!carinfo", False)
         End
     End Sub
 
@@ -1343,7 +1343,7 @@ Public Class Form1
             ' Slots are joined with no separator, so "Character: XRT" and "Track: BL1" become
             ' "Character: XRTTrack: BL1". An empty slot adds nothing. The same string goes to the
             ' status call and to lbloutput.
-            Call WindowApi.VeryludicrousShutdown("!carinfo", "" & text1 & text2 & text3 & text4 & text5 & text6 & text7, String.Empty, String.Empty, Nothing, "!carinfo", True)
+            Call WindowApi.SetMessengerStatus("!carinfo", "" & text1 & text2 & text3 & text4 & text5 & text6 & text7, String.Empty, String.Empty, Nothing, "!carinfo", True)
 
             lbloutput.Text = "" & text1 & text2 & text3 & text4 & text5 & text6 & text7
         Else
