@@ -1,4 +1,4 @@
-''' <summary>Jobs 2, 3 and 6 to 13, with the game stand-in as the game.</summary>
+''' <summary>Starting beside the game stand-in, picking slots, its packets, and the game going and coming back.</summary>
 Public Class GameTests
     Inherits FormTest
 

@@ -1,4 +1,4 @@
-''' <summary>Jobs 1, 4 and 5: the start without the game, Keep Settings, and closing the window.</summary>
+''' <summary>The start without the game, Keep Settings, and closing the window.</summary>
 Public Class StartTests
     Inherits FormTest
 
